@@ -1,7 +1,7 @@
 Imports Windows.Devices.Enumeration
 Imports Windows.Devices.Enumeration.Pnp
 Partial Module Module1
-    Private Async Sub DeviceEnumAsync()
+    Private Async Function MainAsync() As Task
 
         Dim Devices = PKEYS.Keys
 
@@ -104,7 +104,7 @@ Partial Module Module1
 
         DumpProperties(o.Properties, "CreateFromIdAsync(" & connectedReally & ")")
 
-    End Sub
+    End Function
 
 
 End Module
