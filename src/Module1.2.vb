@@ -99,10 +99,12 @@ Partial Module Module1
 
         STDOUT.WriteLine("---------------------------------------------------------")
 
-        ' This must run after the first loop, which sets connectedReally.
-        Dim o = Await PnpObject.CreateFromIdAsync(PnpObjectType.Device, connectedReally, requestedProperties)
+        ' This must run after the first loop, which sets connectedReally; with no connected device it is skipped.
+        If connectedReally IsNot Nothing Then
+            Dim o = Await PnpObject.CreateFromIdAsync(PnpObjectType.Device, connectedReally, requestedProperties)
 
-        DumpProperties(o.Properties, "CreateFromIdAsync(" & connectedReally & ")")
+            DumpProperties(o.Properties, "CreateFromIdAsync(" & connectedReally & ")")
+        End If
 
     End Function
 

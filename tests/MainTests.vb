@@ -1,6 +1,6 @@
 ' Runs the program through Module1.Main on the sample store in stubs/.
 Public Class MainTests
-    Private ConsoleText, Report As String
+    Private ConsoleText, ReportFile, Report As String
 
     Public Sub New()
         Dim out As New StringWriter, original = Console.Out
@@ -11,7 +11,8 @@ Public Class MainTests
             Console.SetOut(original)
         End Try
         ConsoleText = out.ToString()
-        Report = File.ReadAllText(ConsoleText.Split(Environment.NewLine)(0).Substring("Writing output to ".Length))
+        ReportFile = ConsoleText.Split(Environment.NewLine)(0).Substring("Writing output to ".Length)
+        Report = File.ReadAllText(ReportFile)
     End Sub
 
     Private Function Count(text As String) As Integer
@@ -44,6 +45,21 @@ Public Class MainTests
     Public Sub LooksUpTheFirstConnectedDevice()
         Dim entry = Report.Substring(Report.IndexOf("[CreateFromIdAsync(USB\VID_1234&PID_0001\1)] - USB Keyboard"))
         Assert.Contains("    DEVPKEY_Device_DeviceDesc=USB Input Device", entry)
+    End Sub
+
+    <Fact>
+    Public Sub SkipsTheLookupWhenNoDeviceIsConnected()
+        Dim store = Path.GetTempFileName()
+        File.WriteAllText(store, "[{""Type"": ""DeviceContainer"", ""Id"": ""c"", ""Properties"": {""System.ItemNameDisplay"": ""Hub"", ""System.Devices.Connected"": true}}]")
+        Environment.SetEnvironmentVariable("PNP_DEVICES", store)
+        Try
+            Module1.Main()
+        Finally
+            Environment.SetEnvironmentVariable("PNP_DEVICES", Nothing)
+        End Try
+        Report = File.ReadAllText(ReportFile)
+        Assert.Contains("[PnpObject.FindAllAsync(DeviceContainer)] - Hub", Report)
+        Assert.DoesNotContain("CreateFromIdAsync", Report)
     End Sub
 
     <Fact>
