@@ -3,15 +3,13 @@ Imports Windows.Devices.Enumeration.Pnp
 Partial Module Module1
     Private Async Function MainAsync() As Task
 
-        Dim Devices = PKEYS.Keys
-
-        Dim requestedProperties() = STANDARDPROPS.Concat(Devices).ToArray
+        Dim requestedProperties() = STANDARDPROPS.Concat(PKEYS.Keys).ToArray
 
         Dim pos = Await PnpObject.FindAllAsync(PnpObjectType.DeviceContainer, {"System.ItemNameDisplay", "System.Devices.Connected"}, "System.Devices.Connected:=true")
 
         ' The connected set holds display names, not ids, so each later filter matches any object
         ' whose name equals a connected container's name.
-        Dim connected = New HashSet(Of String)(pos.[Select](Function(i) CStr(i.Properties("System.ItemNameDisplay"))))
+        Dim connected = New HashSet(Of String)(pos.Select(Function(i) CStr(i.Properties("System.ItemNameDisplay"))))
 
         Dim connectedReally As String = Nothing
 
