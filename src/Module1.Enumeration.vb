@@ -5,42 +5,42 @@ Partial Module Module1
 
         Dim requestedProperties() = STANDARDPROPS.Concat(PKEYS.Keys).ToArray
 
-        Dim pos = Await PnpObject.FindAllAsync(PnpObjectType.DeviceContainer, {"System.ItemNameDisplay", "System.Devices.Connected"}, "System.Devices.Connected:=true")
+        Dim connectedContainers = Await PnpObject.FindAllAsync(PnpObjectType.DeviceContainer, {"System.ItemNameDisplay", "System.Devices.Connected"}, "System.Devices.Connected:=true")
 
         ' The connected set holds display names, not ids, so each later filter matches any object
         ' whose name equals a connected container's name.
-        Dim connected = New HashSet(Of String)(pos.Select(Function(i) CStr(i.Properties("System.ItemNameDisplay"))))
+        Dim connected = New HashSet(Of String)(connectedContainers.Select(Function(i) CStr(i.Properties("System.ItemNameDisplay"))))
 
-        Dim connectedReally As String = Nothing
+        Dim firstConnectedId As String = Nothing
 
 
         STDOUT.WriteLine("---------------------------------------------------------")
 
 
-        Dim dis = Await DeviceInformation.FindAllAsync
+        Dim devices = Await DeviceInformation.FindAllAsync
 
 
-        Dim flipflop As New HashSet(Of String)
+        Dim dumpedIds As New HashSet(Of String)
 
         ' Sorting by instance id makes the first dumped entry, and so the id kept for the final
         ' lookup, the same on every run.
-        For Each di In dis.OrderBy(Function(d) d.Properties("System.Devices.DeviceInstanceId"))
+        For Each di In devices.OrderBy(Function(d) d.Properties("System.Devices.DeviceInstanceId"))
 
             Dim id As String = di.Properties("System.Devices.DeviceInstanceId")
 
             If Not connected.Contains(di.Properties("System.ItemNameDisplay")) Then
                 ' do nothing
-            ElseIf flipflop.Contains(id) Then
+            ElseIf dumpedIds.Contains(id) Then
                 ' do nothing
             Else
-                flipflop.Add(id)
+                dumpedIds.Add(id)
 
                 DumpProperties(di.Properties, "DeviceInformation.FindAllAsync")
 
                 ' This keeps the lowest sorted instance id that passed the filter, for the final
                 ' lookup.
-                If connectedReally Is Nothing Then
-                    connectedReally = id
+                If firstConnectedId Is Nothing Then
+                    firstConnectedId = id
                 End If
             End If
 
@@ -97,11 +97,11 @@ Partial Module Module1
 
         STDOUT.WriteLine("---------------------------------------------------------")
 
-        ' This must run after the first loop, which sets connectedReally; with no connected device it is skipped.
-        If connectedReally IsNot Nothing Then
-            Dim o = Await PnpObject.CreateFromIdAsync(PnpObjectType.Device, connectedReally, requestedProperties)
+        ' This must run after the first loop, which sets firstConnectedId; with no connected device it is skipped.
+        If firstConnectedId IsNot Nothing Then
+            Dim o = Await PnpObject.CreateFromIdAsync(PnpObjectType.Device, firstConnectedId, requestedProperties)
 
-            DumpProperties(o.Properties, "CreateFromIdAsync(" & connectedReally & ")")
+            DumpProperties(o.Properties, "CreateFromIdAsync(" & firstConnectedId & ")")
         End If
 
     End Function
